@@ -142,7 +142,7 @@ Public Class ButtonMaker
         "POSITION: absolute; BORDER-LEFT: white 2px solid; " & _
         "BORDER-RIGHT: rgb(128,128,128) 2px solid; " & _
         "BORDER-TOP: white 2px solid; FONT-SIZE: 11px; " & _
-        "FONT-FAMILY: Verdana, Arial, Helvetica"
+        "FONT-FAMILY: Verdana, Arial, Helvetica;"
 
         StyleHover = "BACKGROUND-COLOR: rgb(200,194,183); " & _
         "BORDER-BOTTOM: rgb(128,128,128) 2px solid; " & _
@@ -288,24 +288,24 @@ Public Class ButtonMaker
 
         _strtext.Append("<script type=""text/javascript"">" & _
         "var $a=false;" & _
-        "void function ButtonDown($b){" & _
-        "var oH=$b.parentElement.children(0);" & _
-        "var oC=$b.parentElement.children(1);" & _
-        "var oD=$b.parentElement.children(2);" & _
+        "function ButtonDown($b){" & _
+        "var oH=$b.parentElement.children[0];" & _
+        "var oC=$b.parentElement.children[1];" & _
+        "var oD=$b.parentElement.children[2];" & _
         "oD.style.display=""inline"";" & _
         "oH.style.display=""none"";" & _
         "oC.style.display=""none"";" & _
         "$a=true;" & _
         "};" & _
-        "void function ButtonHover(On,$b){" & _
-        "if($b.IsParent.toLowerCase()==""true""){" & _
-        "var oH=$b.children(0);" & _
-        "var oC=$b.children(1);" & _
-        "var oD=$b.children(2);" & _
+        "function ButtonHover(On,$b){" & _
+        "if($b.getAttribute(""IsParent"").toLowerCase()==""true""){" & _
+        "var oH=$b.children[0];" & _
+        "var oC=$b.children[1];" & _
+        "var oD=$b.children[2];" & _
         "}else{" & _
-        "var oH=$b.parentElement.children(0);" & _
-        "var oC=$b.parentElement.children(1);" & _
-        "var oD=$b.parentElement.children(2);" & _
+        "var oH=$b.parentElement.children[0];" & _
+        "var oC=$b.parentElement.children[1];" & _
+        "var oD=$b.parentElement.children[2];" & _
         "};" & _
         "if(On){if($a){" & _
         "oH.style.display=""none"";" & _
@@ -321,10 +321,10 @@ Public Class ButtonMaker
         "oD.style.display=""none"";" & _
         "$a=false;}" & _
         "};" & _
-        "void function ButtonHoverOff($b){" & _
-        "var oH=$b.parentElement.children(0);" & _
-        "var oC=$b.parentElement.children(1);" & _
-        "var oD=$b.parentElement.children(2);" & _
+        "function ButtonHoverOff($b){" & _
+        "var oH=$b.parentElement.children[0];" & _
+        "var oC=$b.parentElement.children[1];" & _
+        "var oD=$b.parentElement.children[2];" & _
         "if(oD.style.display==""none""){" & _
         "oH.style.display=""none"";" & _
         "oC.style.display=""inline"";" & _

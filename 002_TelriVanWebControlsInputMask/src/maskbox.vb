@@ -98,8 +98,8 @@ Public Class MaskBox
     Protected Overrides Sub Render(ByVal output As HtmlTextWriter)
         ' Masking runs before MyBase.Render so the value written to the page is the formatted one.
         SetTextIntoMask()
-        ' The client script reads this attribute as $a.mask to fill an empty box on focus and to
-        ' clear it again on blur.
+        ' The client script reads this attribute with getAttribute("mask") to fill an empty box on
+        ' focus and to clear it again on blur.
         Me.Attributes("mask") = Mask
         ' These handler names must match the functions emitted by RegisterScript.
         Me.Attributes("OnKeyDown") = "javascript:EE_KeyDown(this);"
@@ -317,7 +317,7 @@ Public Class MaskBox
                         "r.moveStart('character',$b);" + _
                         "r.moveEnd('character',$b+1-$a.value.length);" + _
                         "r.select();" + _
-                        "}" + _
+                        "}else $a.setSelectionRange($b,$b+1);" + _
                 "};" + _
                 "function EE_getSelectionStart($a){" + _
                         "if($a.createTextRange){" + _
@@ -346,10 +346,10 @@ Public Class MaskBox
                         "EE_SetupCaretPos($a);" + _
                 "};" + _
                 "function EE_DisplayMask($a){" + _
-                        "if($a.value=="""")$a.value=$a.mask;" + _
+                        "if($a.value=="""")$a.value=$a.getAttribute(""mask"");" + _
                 "};" + _
                 "function EE_LostFocus($a){" + _
-                        "if($a.value==$a.mask)$a.value="""";}")
+                        "if($a.value==$a.getAttribute(""mask""))$a.value="""";}")
 
 
         s.Append(Chr(13) + Chr(10) + Chr(13) + Chr(10))
