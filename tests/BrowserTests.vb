@@ -3,18 +3,16 @@ Imports OpenQA.Selenium.Interactions
 Imports OpenQA.Selenium.Support.UI
 Imports Xunit
 
-<Collection("Site")>
-Public Class BrowserTests
-    Private ReadOnly site As Site
-
-    Public Sub New(ByVal site As Site)
-        Me.site = site
+Partial Public Class PageTests
+    ''' <summary>Waits until the page that a postback loads holds the given markup.</summary>
+    Private Shared Sub WaitFor(ByVal browser As IWebDriver, ByVal markup As String)
+        Dim wait As New WebDriverWait(browser, TimeSpan.FromSeconds(30))
+        wait.Until(Function(b) b.PageSource.Contains(markup))
     End Sub
 
     <Fact>
     Public Sub MaskBoxFillsItsSlotsAsDigitsAreTyped()
-        Using browser As IWebDriver = site.OpenBrowser()
-            browser.Navigate().GoToUrl(Site.Url("Form2.aspx"))
+        Using browser As IWebDriver = site.OpenBrowser("Form2.aspx")
             Dim box As IWebElement = browser.FindElement(By.Id("MaskBox1"))
             Dim typing As New Actions(browser)
             typing.SendKeys(Keys.Tab).Perform()
@@ -26,14 +24,13 @@ Public Class BrowserTests
             typing.SendKeys(Keys.Backspace).Perform()
             Assert.Equal("(212) 55_-____", box.GetDomProperty("value"))
             browser.FindElement(By.Id("Button1")).Click()
-            Assert.Contains("Text: (212) 55_-____" & vbLf & "Text Un-Masked: 21255", browser.FindElement(By.Id("Label1")).Text)
+            WaitFor(browser, "<br>Text: (212) 55_-____<br>Text Un-Masked: 21255</span>")
         End Using
     End Sub
 
     <Fact>
     Public Sub ButtonMakerSwitchesFacesAndPostsBackOnRelease()
-        Using browser As IWebDriver = site.OpenBrowser()
-            browser.Navigate().GoToUrl(Site.Url("ButtonSample.aspx"))
+        Using browser As IWebDriver = site.OpenBrowser("ButtonSample.aspx")
             Dim button As IWebElement = browser.FindElement(By.Id("ButtonMaker1"))
             Dim faces As Func(Of Object) = Function() CType(browser, IJavaScriptExecutor).ExecuteScript(
                 "return Array.prototype.map.call(arguments[0].children, function(f){return f.style.display}).join()", button)
@@ -47,8 +44,9 @@ Public Class BrowserTests
             mouse.MoveToElement(button).ClickAndHold().Perform()
             Assert.Equal("none,none,inline", faces())
             mouse.Release().Perform()
-            Dim wait As New WebDriverWait(browser, TimeSpan.FromSeconds(30))
-            wait.Until(Function(b) b.FindElement(By.Id("Label1")).Text = "Clicks: 1")
+            WaitFor(browser, "<span id=""Label1"">Clicks: 1</span>")
+            mouse.MoveToElement(browser.FindElement(By.Id("ButtonMaker1"))).Click().Perform()
+            WaitFor(browser, "<span id=""Label1"">Clicks: 2</span>")
         End Using
     End Sub
 End Class

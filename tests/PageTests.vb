@@ -1,8 +1,9 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-<Collection("Site")>
-Public Class Form2Tests
+Partial Public Class PageTests
+    Implements IClassFixture(Of Site)
+
     Private ReadOnly site As Site
 
     Public Sub New(ByVal site As Site)
@@ -37,15 +38,6 @@ Public Class Form2Tests
     Public Sub PartialAndOverlongNumbersAreFittedIntoTheMask()
         Assert.Equal("(123) 45_-____", BoxValue(PostNumber("123-45")))
         Assert.Equal("(212) 555-1234", BoxValue(PostNumber("212555123499")))
-    End Sub
-End Class
-
-<Collection("Site")>
-Public Class ButtonSampleTests
-    Private ReadOnly site As Site
-
-    Public Sub New(ByVal site As Site)
-        Me.site = site
     End Sub
 
     <Fact>

@@ -5,11 +5,10 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports OpenQA.Selenium.Chrome
-Imports Xunit
 
 ''' <summary>
-''' The sample site, served by the repository's start script on a port of its own for the tests
-''' of the "Site" collection, and stopped when they are done.
+''' The sample site, served by the repository's start script on a port of its own for the page
+''' tests, and stopped when they are done.
 ''' </summary>
 Public Class Site
     Implements IDisposable
@@ -33,7 +32,7 @@ Public Class Site
         Loop
     End Sub
 
-    Public Shared Function Url(ByVal page As String) As String
+    Private Shared Function Url(ByVal page As String) As String
         Return "http://127.0.0.1:" & Port & "/" & page
     End Function
 
@@ -60,11 +59,13 @@ Public Class Site
         End Using
     End Function
 
-    Public Function OpenBrowser() As ChromeDriver
+    Public Function OpenBrowser(ByVal page As String) As ChromeDriver
         Dim options As New ChromeOptions With {.BinaryLocation = "/usr/bin/chromium"}
         options.AddArguments("--headless", "--no-sandbox", "--disable-gpu", "--disable-background-networking",
                              "--disable-component-update", "--disable-sync", "--no-first-run")
-        Return New ChromeDriver(ChromeDriverService.CreateDefaultService("/usr/bin", "chromedriver"), options)
+        Dim browser As New ChromeDriver(ChromeDriverService.CreateDefaultService("/usr/bin", "chromedriver"), options)
+        browser.Navigate().GoToUrl(Url(page))
+        Return browser
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -72,9 +73,4 @@ Public Class Site
         Process.Start("kill", "-TERM " & server.Id).WaitForExit()
         server.WaitForExit()
     End Sub
-End Class
-
-<CollectionDefinition("Site")>
-Public Class SiteCollection
-    Implements ICollectionFixture(Of Site)
 End Class
