@@ -311,7 +311,7 @@ Public Class MaskBox
                 "};" + _
                 "function EE_PutCaretPos($a,$b){" + _
                         "if($b<=0)$b=0;" + _
-                        "if($b>=$a.value.length-1)$j=$a.value.length-1;" + _
+                        "if($b>=$a.value.length-1)$b=$a.value.length-1;" + _
                         "if($a.createTextRange){" + _
                         "var r=$a.createTextRange();" + _
                         "r.moveStart('character',$b);" + _
