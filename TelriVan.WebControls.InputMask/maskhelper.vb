@@ -6,7 +6,7 @@ Public Class MaskHelper
         ' Int32.Parse accepts surrounding spaces and a leading sign, so " -42 " counts as numeric.
         ' Empty text, Nothing and values past the Int32 range, such as ten nines, return False.
         Try
-            Dim int As Integer = System.Int32.Parse(value)
+            System.Int32.Parse(value)
             Return True
         Catch ex As System.Exception
             Return False
