@@ -158,12 +158,12 @@ Public Class MaskBox
 
     Protected Sub RegisterScript()
         Dim s As New StringBuilder
-        s.Append(Chr(13) + Chr(10) + Chr(13) + Chr(10))
+        s.Append(vbCrLf + vbCrLf)
         s.Append("<script type=text/javascript>")
-        s.Append(Chr(13) + Chr(10) + Chr(13) + Chr(10))
-        s.Append("//Product: Input Mask" + Chr(13) + Chr(10))
+        s.Append(vbCrLf + vbCrLf)
+        s.Append("//Product: Input Mask" + vbCrLf)
         s.Append("//Release: 1.2 (11.19.03)")
-        s.Append(Chr(13) + Chr(10) + Chr(13) + Chr(10))
+        s.Append(vbCrLf + vbCrLf)
 
         ' Editing works in overwrite mode: each typed digit or delete cuts one character at the
         ' caret and inserts one, so the value keeps its length. KeyPress cancels every key and
@@ -352,9 +352,9 @@ Public Class MaskBox
                         "if($a.value==$a.getAttribute(""mask""))$a.value="""";}")
 
 
-        s.Append(Chr(13) + Chr(10) + Chr(13) + Chr(10))
+        s.Append(vbCrLf + vbCrLf)
         s.Append("</script>")
-        s.Append(Chr(13) + Chr(10))
+        s.Append(vbCrLf)
 
         ' The key "InputMask" registers the block once per page, so several MaskBox controls share
         ' one copy of the functions.
