@@ -39,7 +39,7 @@ namespace SampleProject
 			Label1.Text = "Mask Format: " + MaskBox1.MaskFormat.ToString();
 			// Label renders Text as raw HTML, so the mask and entered text are HTML-encoded while
 			// the literal <br> tags still break lines.
-			Label1.Text += "<br>Mask: " + HttpUtility.HtmlEncode(MaskBox1.Mask.ToString());
+			Label1.Text += "<br>Mask: " + HttpUtility.HtmlEncode(MaskBox1.Mask);
 			Label1.Text += "<br>Text: " + HttpUtility.HtmlEncode(MaskBox1.Text);
 			Label1.Text += "<br>Text Un-Masked: " + HttpUtility.HtmlEncode(MaskBox1.TextUnMasked);
 		} 
