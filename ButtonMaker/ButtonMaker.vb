@@ -166,42 +166,42 @@ Public Class ButtonMaker
     ''' BORDER-LEFT and BORDER-TOP are kept.
     ''' </summary>
     Private Sub RemoveStyleDefs()
-        Dim sngvart As String = ""
-        Dim sstr As String
+        Dim kept As String = ""
+        Dim entry As String
 
-        For Each sstr In Split(StyleHover, ";")
-            If Left(sstr.Trim.ToLower, 3) <> "top" And Left(sstr.Trim.ToLower, 4) <> "left" And Left(sstr.Trim.ToLower, 5) <> "width" And Left(sstr.Trim.ToLower, 6) <> "height" And Left(sstr.Trim.ToLower, 7) <> "z-index" Then
-                If sngvart.Length > 0 Then
-                    sngvart &= ";" & sstr
+        For Each entry In Split(StyleHover, ";")
+            If Left(entry.Trim.ToLower, 3) <> "top" And Left(entry.Trim.ToLower, 4) <> "left" And Left(entry.Trim.ToLower, 5) <> "width" And Left(entry.Trim.ToLower, 6) <> "height" And Left(entry.Trim.ToLower, 7) <> "z-index" Then
+                If kept.Length > 0 Then
+                    kept &= ";" & entry
                 Else
-                    sngvart = sstr
+                    kept = entry
                 End If
             End If
         Next
-        StyleHover = sngvart
+        StyleHover = kept
 
-        sngvart = ""
-        For Each sstr In Split(StyleNormal, ";")
-            If Left(sstr.Trim.ToLower, 3) <> "top" And Left(sstr.Trim.ToLower, 4) <> "left" And Left(sstr.Trim.ToLower, 5) <> "width" And Left(sstr.Trim.ToLower, 6) <> "height" And Left(sstr.Trim.ToLower, 7) <> "z-index" Then
-                If sngvart.Length > 0 Then
-                    sngvart &= ";" & sstr
+        kept = ""
+        For Each entry In Split(StyleNormal, ";")
+            If Left(entry.Trim.ToLower, 3) <> "top" And Left(entry.Trim.ToLower, 4) <> "left" And Left(entry.Trim.ToLower, 5) <> "width" And Left(entry.Trim.ToLower, 6) <> "height" And Left(entry.Trim.ToLower, 7) <> "z-index" Then
+                If kept.Length > 0 Then
+                    kept &= ";" & entry
                 Else
-                    sngvart = sstr
+                    kept = entry
                 End If
             End If
         Next
-        StyleNormal = sngvart
-        sngvart = ""
-        For Each sstr In Split(StyleDown, ";")
-            If Left(sstr.Trim.ToLower, 3) <> "top" And Left(sstr.Trim.ToLower, 4) <> "left" And Left(sstr.Trim.ToLower, 5) <> "width" And Left(sstr.Trim.ToLower, 6) <> "height" And Left(sstr.Trim.ToLower, 7) <> "z-index" Then
-                If sngvart.Length > 0 Then
-                    sngvart &= ";" & sstr
+        StyleNormal = kept
+        kept = ""
+        For Each entry In Split(StyleDown, ";")
+            If Left(entry.Trim.ToLower, 3) <> "top" And Left(entry.Trim.ToLower, 4) <> "left" And Left(entry.Trim.ToLower, 5) <> "width" And Left(entry.Trim.ToLower, 6) <> "height" And Left(entry.Trim.ToLower, 7) <> "z-index" Then
+                If kept.Length > 0 Then
+                    kept &= ";" & entry
                 Else
-                    sngvart = sstr
+                    kept = entry
                 End If
             End If
         Next
-        StyleDown = sngvart
+        StyleDown = kept
 
     End Sub
 
@@ -284,9 +284,9 @@ Public Class ButtonMaker
     ''' there are.
     ''' </summary>
     Protected Sub RegisterScript()
-        Dim _strtext As New System.Text.StringBuilder
+        Dim script As New System.Text.StringBuilder
 
-        _strtext.Append("<script type=""text/javascript"">" & _
+        script.Append("<script type=""text/javascript"">" & _
         "var $a=false;" & _
         "function ButtonDown($b){" & _
         "var oH=$b.parentElement.children[0];" & _
@@ -332,7 +332,7 @@ Public Class ButtonMaker
         "}}" & _
         "</script>")
 
-        Page.RegisterClientScriptBlock("ButtonMaker", _strtext.ToString)
+        Page.RegisterClientScriptBlock("ButtonMaker", script.ToString)
     End Sub
 
 End Class
