@@ -240,7 +240,7 @@ Public Class ButtonMaker
 
         ' IsParent="True" tells ButtonHover to use this DIV's own children. Mouse-up clears the
         ' pressed flag, shows hover, then posts back.
-        output.Write("<DIV id=""" & ClientID & """ IsParent=""True"" onmouseup=""$a=false;ButtonHover(true,this);" & Page.GetPostBackEventReference(Me, "") & """")
+        output.Write("<DIV id=""" & ClientID & """ IsParent=""True"" onmouseup=""bMouseDown=false;ButtonHover(true,this);" & Page.GetPostBackEventReference(Me, "") & """")
         ' Hex of the ARGB value keeps only the last six digits, which drops the alpha byte. For
         ' example, Black gives FF000000, written as #000000.
         output.Write("Style=""CURSOR: Pointer; BORDER-RIGHT: #" & Right(Hex(BorderColor.ToArgb), 6) & " " & Border & "px solid; BORDER-TOP: #" & _
@@ -287,27 +287,27 @@ Public Class ButtonMaker
         Dim script As New System.Text.StringBuilder
 
         script.Append("<script type=""text/javascript"">" & _
-        "var $a=false;" & _
-        "function ButtonDown($b){" & _
-        "var oH=$b.parentElement.children[0];" & _
-        "var oC=$b.parentElement.children[1];" & _
-        "var oD=$b.parentElement.children[2];" & _
+        "var bMouseDown=false;" & _
+        "function ButtonDown(oElement){" & _
+        "var oH=oElement.parentElement.children[0];" & _
+        "var oC=oElement.parentElement.children[1];" & _
+        "var oD=oElement.parentElement.children[2];" & _
         "oD.style.display=""inline"";" & _
         "oH.style.display=""none"";" & _
         "oC.style.display=""none"";" & _
-        "$a=true;" & _
+        "bMouseDown=true;" & _
         "};" & _
-        "function ButtonHover(On,$b){" & _
-        "if($b.getAttribute(""IsParent"").toLowerCase()==""true""){" & _
-        "var oH=$b.children[0];" & _
-        "var oC=$b.children[1];" & _
-        "var oD=$b.children[2];" & _
+        "function ButtonHover(On,oElement){" & _
+        "if(oElement.getAttribute(""IsParent"").toLowerCase()==""true""){" & _
+        "var oH=oElement.children[0];" & _
+        "var oC=oElement.children[1];" & _
+        "var oD=oElement.children[2];" & _
         "}else{" & _
-        "var oH=$b.parentElement.children[0];" & _
-        "var oC=$b.parentElement.children[1];" & _
-        "var oD=$b.parentElement.children[2];" & _
+        "var oH=oElement.parentElement.children[0];" & _
+        "var oC=oElement.parentElement.children[1];" & _
+        "var oD=oElement.parentElement.children[2];" & _
         "};" & _
-        "if(On){if($a){" & _
+        "if(On){if(bMouseDown){" & _
         "oH.style.display=""none"";" & _
         "oC.style.display=""none"";" & _
         "oD.style.display=""inline"";" & _
@@ -319,12 +319,12 @@ Public Class ButtonMaker
         "oH.style.display=""none"";" & _
         "oC.style.display=""inline"";" & _
         "oD.style.display=""none"";" & _
-        "$a=false;}" & _
+        "bMouseDown=false;}" & _
         "};" & _
-        "function ButtonHoverOff($b){" & _
-        "var oH=$b.parentElement.children[0];" & _
-        "var oC=$b.parentElement.children[1];" & _
-        "var oD=$b.parentElement.children[2];" & _
+        "function ButtonHoverOff(oElement){" & _
+        "var oH=oElement.parentElement.children[0];" & _
+        "var oC=oElement.parentElement.children[1];" & _
+        "var oD=oElement.parentElement.children[2];" & _
         "if(oD.style.display==""none""){" & _
         "oH.style.display=""none"";" & _
         "oC.style.display=""inline"";" & _

@@ -43,7 +43,7 @@ Partial Public Class PageTests
     <Fact>
     Public Sub RendersABorderedDivWithThreeFacesInZOrder()
         Dim html As String = site.GetPage("ButtonSample.aspx")
-        Assert.Contains("<DIV id=""ButtonMaker1"" IsParent=""True"" onmouseup=""$a=false;ButtonHover(true,this);__doPostBack('ButtonMaker1','')""Style=""CURSOR: Pointer; BORDER-RIGHT: #000000 1px solid; BORDER-TOP: #000000 1px solid; BORDER-LEFT: #000000 1px solid; WIDTH: 65px; BORDER-BOTTOM: #000000 1px solid; POSITION: relative; HEIGHT: 28px;""", html)
+        Assert.Contains("<DIV id=""ButtonMaker1"" IsParent=""True"" onmouseup=""bMouseDown=false;ButtonHover(true,this);__doPostBack('ButtonMaker1','')""Style=""CURSOR: Pointer; BORDER-RIGHT: #000000 1px solid; BORDER-TOP: #000000 1px solid; BORDER-LEFT: #000000 1px solid; WIDTH: 65px; BORDER-BOTTOM: #000000 1px solid; POSITION: relative; HEIGHT: 28px;""", html)
         Dim faces As MatchCollection = Regex.Matches(html, "FONT-FAMILY: Verdana, Arial, Helvetica; TOP: 0px; Z-INDEX: (\d+); LEFT: 0px; WIDTH: 63px; HEIGHT: 26px; ""><tr><td align=""center"" valign=""center"">Click me</td>")
         Assert.Equal({"100", "103", "101"}, faces.Cast(Of Match).Select(Function(m) m.Groups(1).Value))
         Assert.Single(Regex.Matches(html, "function ButtonHoverOff"))
