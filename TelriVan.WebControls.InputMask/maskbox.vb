@@ -171,9 +171,9 @@ Public Class MaskBox
         ' right arrows. Backspace walks left past literal characters until it reaches a digit or
         ' an underscore. When focus finds no digit or underscore anywhere, a text box shows "<
         ' invalid mask >" in red.
-        s.Append("function EE_IsData($a,$b){" + _
-                        "if($b>=0){" + _
-                        "var x=$a.value.charCodeAt($b);" + _
+        s.Append("function EE_IsData(box,pos){" + _
+                        "if(pos>=0){" + _
+                        "var x=box.value.charCodeAt(pos);" + _
                         "if(x>=48&&x<=57)return true;" + _
                         "else{" + _
                         "return false;" + _
@@ -182,174 +182,174 @@ Public Class MaskBox
                         "return false;" + _
                         "}" + _
                 "};" + _
-                "function EE_KeyPress($a){" + _
+                "function EE_KeyPress(box){" + _
                         "var k=EE_GetKeyCode();" + _
                         "var c=EE_GetKeyString(k);" + _
-                        "var x=EE_getSelectionStart($a);" + _
+                        "var x=EE_getSelectionStart(box);" + _
                         "event.returnValue=false;" + _
-                        "if(k>=48&&k<=57)EE_KeyNumber($a,x,c);" + _
+                        "if(k>=48&&k<=57)EE_KeyNumber(box,x,c);" + _
                 "};" + _
-                "function EE_KeyDown($a){" + _
+                "function EE_KeyDown(box){" + _
                         "var k=EE_GetKeyCode();" + _
-                        "var x=EE_getSelectionStart($a);" + _
+                        "var x=EE_getSelectionStart(box);" + _
                         "if(k==8||k==37||k==39||k==46){" + _
                         "event.returnValue=false;" + _
-                        "if(k==8)EE_KeyBackspace($a,x);" + _
-                        "else if(k==37)EE_PushCaretPos($a,0);" + _
-                        "else if(k==39)EE_PushCaretPos($a,1);" + _
-                        "else if(k==46)EE_KeyDelete($a,x);" + _
+                        "if(k==8)EE_KeyBackspace(box,x);" + _
+                        "else if(k==37)EE_PushCaretPos(box,0);" + _
+                        "else if(k==39)EE_PushCaretPos(box,1);" + _
+                        "else if(k==46)EE_KeyDelete(box,x);" + _
                         "}" + _
                 "};" + _
-                "function EE_KeyNumber($a,$b,c){" + _
-                        "EE_CutMask($a,$b,1);" + _
-                        "EE_InsertChar($a,c,$b);" + _
-                        "EE_PutCaretPos($a,$b);" + _
-                        "EE_PushCaretPos($a,1);" + _
+                "function EE_KeyNumber(box,pos,c){" + _
+                        "EE_CutMask(box,pos,1);" + _
+                        "EE_InsertChar(box,c,pos);" + _
+                        "EE_PutCaretPos(box,pos);" + _
+                        "EE_PushCaretPos(box,1);" + _
                 "};" + _
-                "function EE_KeyDelete($a,$b){" + _
-                        "EE_CutMask($a,$b,1);" + _
-                        "EE_InsertChar($a,""_"",$b);" + _
-                        "EE_PutCaretPos($a,$b);" + _
+                "function EE_KeyDelete(box,pos){" + _
+                        "EE_CutMask(box,pos,1);" + _
+                        "EE_InsertChar(box,""_"",pos);" + _
+                        "EE_PutCaretPos(box,pos);" + _
                 "};" + _
-                "function EE_KeyBackspace($a,$b){" + _
-                        "var $z=false;" + _
-                        "var oP=$b;" + _
-                        "while($z==false&&$b>0){" + _
-                        "var x=EE_CharAtCaretPos($a,$b-1);" + _
-                        "if(EE_IsData($a,$b-1)){" + _
-                        "EE_CutMask($a,$b,0);" + _
-                        "EE_InsertChar($a,""_"",$b-1);" + _
-                        "$z=true;" + _
-                        "EE_PutCaretPos($a,$b-1);" + _
+                "function EE_KeyBackspace(box,pos){" + _
+                        "var done=false;" + _
+                        "var oP=pos;" + _
+                        "while(done==false&&pos>0){" + _
+                        "var x=EE_CharAtCaretPos(box,pos-1);" + _
+                        "if(EE_IsData(box,pos-1)){" + _
+                        "EE_CutMask(box,pos,0);" + _
+                        "EE_InsertChar(box,""_"",pos-1);" + _
+                        "done=true;" + _
+                        "EE_PutCaretPos(box,pos-1);" + _
                         "}else if(x==""_""){" + _
-                        "$z=true;" + _
-                        "EE_PutCaretPos($a,$b-1);" + _
+                        "done=true;" + _
+                        "EE_PutCaretPos(box,pos-1);" + _
                         "};" + _
-                        "$b--;" + _
+                        "pos--;" + _
                         "};" + _
-                        "if(!$z)EE_PutCaretPos($a,oP);" + _
+                        "if(!done)EE_PutCaretPos(box,oP);" + _
                 "};" + _
-                "function EE_PushCaretPos($a,$d){" + _
-                        "var k=EE_getSelectionStart($a);" + _
-                        "var x=EE_CharAtCaretPos($a,k);" + _
+                "function EE_PushCaretPos(box,direction){" + _
+                        "var k=EE_getSelectionStart(box);" + _
+                        "var x=EE_CharAtCaretPos(box,k);" + _
                         "do{" + _
-                        "if($d==0){" + _
-                        "if(k>0)EE_PutCaretPos($a,--k);" + _
+                        "if(direction==0){" + _
+                        "if(k>0)EE_PutCaretPos(box,--k);" + _
                         "}else{" + _
-                        "if(k<$a.value.length-1)EE_PutCaretPos($a,++k);" + _
+                        "if(k<box.value.length-1)EE_PutCaretPos(box,++k);" + _
                         "};" + _
-                        "x=EE_CharAtCaretPos($a,k);" + _
-                        "}while(x!=""_""&&k<$a.value.length-1&&k!=0&&!EE_IsData($a,k));" + _
-                        "EE_SetupCaretPos($a);" + _
+                        "x=EE_CharAtCaretPos(box,k);" + _
+                        "}while(x!=""_""&&k<box.value.length-1&&k!=0&&!EE_IsData(box,k));" + _
+                        "EE_SetupCaretPos(box);" + _
                 "};" + _
-                "function EE_InsertChar($a,c,$b){" + _
-                        "var x=$a.value;" + _
-                        "var $e=x.substring(0,$b);" + _
-                        "var $f=x.substring($b,x.length);" + _
-                        "$a.value=$e+c+$f;" + _
+                "function EE_InsertChar(box,c,pos){" + _
+                        "var x=box.value;" + _
+                        "var before=x.substring(0,pos);" + _
+                        "var after=x.substring(pos,x.length);" + _
+                        "box.value=before+c+after;" + _
                 "};" + _
-                "function EE_CutMask($a,k,$d){" + _
-                        "var x=$a.value;" + _
-                        "if($d==0){" + _
-                        "var $e=x.substring(0,k-1);" + _
-                        "var $f=x.substring(k,x.length);" + _
+                "function EE_CutMask(box,k,direction){" + _
+                        "var x=box.value;" + _
+                        "if(direction==0){" + _
+                        "var before=x.substring(0,k-1);" + _
+                        "var after=x.substring(k,x.length);" + _
                         "}else{" + _
-                        "var $e=x.substring(0,k);" + _
-                        "var $f=x.substring(k+1,x.length);" + _
+                        "var before=x.substring(0,k);" + _
+                        "var after=x.substring(k+1,x.length);" + _
                         "};" + _
-                        "$a.value=$e+$f;" + _
+                        "box.value=before+after;" + _
                 "};" + _
-                "function EE_OnClick($a){" + _
-                        "var x=EE_getSelectionStart($a);" + _
-                        "EE_PutCaretPos($a,x);" + _
-                        "EE_SetupCaretPos($a);" + _
+                "function EE_OnClick(box){" + _
+                        "var x=EE_getSelectionStart(box);" + _
+                        "EE_PutCaretPos(box,x);" + _
+                        "EE_SetupCaretPos(box);" + _
                 "};" + _
                 "function EE_GetKeyCode(){" + _
-                        "var $g=(document.layers)?$h.which:event.keyCode;" + _
-                        "return $g;" + _
+                        "var code=(document.layers)?evt.which:event.keyCode;" + _
+                        "return code;" + _
                 "};" + _
-                "function EE_GetKeyString($g){" + _
-                        "var x=String.fromCharCode($g);" + _
+                "function EE_GetKeyString(code){" + _
+                        "var x=String.fromCharCode(code);" + _
                         "return x;" + _
                 "};" + _
-                "function EE_CharAtCaretPos($a,$b){" + _
-                        "var x=$a.value.split("""");" + _
-                        "if($b>=0&&$b<x.length)" + _
-                        "return x[$b];" + _
+                "function EE_CharAtCaretPos(box,pos){" + _
+                        "var x=box.value.split("""");" + _
+                        "if(pos>=0&&pos<x.length)" + _
+                        "return x[pos];" + _
                         "else{" + _
                         "return """";" + _
                         "}" + _
                 "};" + _
-                "function EE_SetupCaretPos($a){" + _
-                        "var x=EE_getSelectionStart($a);" + _
-                        "var $i=false;" + _
+                "function EE_SetupCaretPos(box){" + _
+                        "var x=EE_getSelectionStart(box);" + _
+                        "var found=false;" + _
                         "var oP=x;" + _
-                        "while(x<$a.value.length-1&&$i==false){" + _
-                        "var y=EE_CharAtCaretPos($a,x);" + _
-                        "if(EE_IsData($a,x)||y==""_""){" + _
-                        "EE_PutCaretPos($a,x);" + _
-                        "$i=true;" + _
+                        "while(x<box.value.length-1&&found==false){" + _
+                        "var y=EE_CharAtCaretPos(box,x);" + _
+                        "if(EE_IsData(box,x)||y==""_""){" + _
+                        "EE_PutCaretPos(box,x);" + _
+                        "found=true;" + _
                         "};" + _
                         "x++;" + _
                         "};" + _
-                        "if(!$i){" + _
-                        "while(x>=0&&$i==false){" + _
-                        "var y=EE_CharAtCaretPos($a,x);" + _
-                        "if(EE_IsData($a,x)||y==""_""){" + _
-                        "EE_PutCaretPos($a,x);" + _
-                        "$i=true;" + _
+                        "if(!found){" + _
+                        "while(x>=0&&found==false){" + _
+                        "var y=EE_CharAtCaretPos(box,x);" + _
+                        "if(EE_IsData(box,x)||y==""_""){" + _
+                        "EE_PutCaretPos(box,x);" + _
+                        "found=true;" + _
                         "};" + _
                         "x--;" + _
                         "}" + _
                         "};" + _
-                        "if(!$i){" + _
-                        "if($a.type==""text""){" + _
-                        "$a.style.color=""rgb(255,0,0)"";" + _
-                        "$a.value=""< invalid mask >"";" + _
+                        "if(!found){" + _
+                        "if(box.type==""text""){" + _
+                        "box.style.color=""rgb(255,0,0)"";" + _
+                        "box.value=""< invalid mask >"";" + _
                         "}" + _
                         "}" + _
                 "};" + _
-                "function EE_PutCaretPos($a,$b){" + _
-                        "if($b<=0)$b=0;" + _
-                        "if($b>=$a.value.length-1)$b=$a.value.length-1;" + _
-                        "if($a.createTextRange){" + _
-                        "var r=$a.createTextRange();" + _
-                        "r.moveStart('character',$b);" + _
-                        "r.moveEnd('character',$b+1-$a.value.length);" + _
+                "function EE_PutCaretPos(box,pos){" + _
+                        "if(pos<=0)pos=0;" + _
+                        "if(pos>=box.value.length-1)pos=box.value.length-1;" + _
+                        "if(box.createTextRange){" + _
+                        "var r=box.createTextRange();" + _
+                        "r.moveStart('character',pos);" + _
+                        "r.moveEnd('character',pos+1-box.value.length);" + _
                         "r.select();" + _
-                        "}else $a.setSelectionRange($b,$b+1);" + _
+                        "}else box.setSelectionRange(pos,pos+1);" + _
                 "};" + _
-                "function EE_getSelectionStart($a){" + _
-                        "if($a.createTextRange){" + _
-                        "$k=document.selection.createRange().duplicate();" + _
-                        "$k.moveEnd(""character"",$a.value.length);" + _
-                        "$b=$a.value.lastIndexOf($k.text);" + _
-                        "if($k.text=="""")$b=$a.value.length;" + _
-                        "return $b;" + _
+                "function EE_getSelectionStart(box){" + _
+                        "if(box.createTextRange){" + _
+                        "range=document.selection.createRange().duplicate();" + _
+                        "range.moveEnd(""character"",box.value.length);" + _
+                        "pos=box.value.lastIndexOf(range.text);" + _
+                        "if(range.text=="""")pos=box.value.length;" + _
+                        "return pos;" + _
                         "}else{" + _
-                        "return $a.selectionStart;" + _
+                        "return box.selectionStart;" + _
                         "}" + _
                 "};" + _
-                "function EE_getSelectionEnd($a){" + _
-                        "if($a.createTextRange){" + _
-                        "$k=document.selection.createRange().duplicate();" + _
-                        "$k.moveStart(""character"",-$a.value.length);" + _
-                        "$b=$k.text.length;" + _
-                        "return $b;" + _
+                "function EE_getSelectionEnd(box){" + _
+                        "if(box.createTextRange){" + _
+                        "range=document.selection.createRange().duplicate();" + _
+                        "range.moveStart(""character"",-box.value.length);" + _
+                        "pos=range.text.length;" + _
+                        "return pos;" + _
                         "}else{" + _
-                        "return $a.selectionEnd;" + _
+                        "return box.selectionEnd;" + _
                         "}" + _
                 "};" + _
-                "function EE_GotFocus($a){" + _
-                        "EE_DisplayMask($a);" + _
-                        "EE_PutCaretPos($a,0);" + _
-                        "EE_SetupCaretPos($a);" + _
+                "function EE_GotFocus(box){" + _
+                        "EE_DisplayMask(box);" + _
+                        "EE_PutCaretPos(box,0);" + _
+                        "EE_SetupCaretPos(box);" + _
                 "};" + _
-                "function EE_DisplayMask($a){" + _
-                        "if($a.value=="""")$a.value=$a.getAttribute(""mask"");" + _
+                "function EE_DisplayMask(box){" + _
+                        "if(box.value=="""")box.value=box.getAttribute(""mask"");" + _
                 "};" + _
-                "function EE_LostFocus($a){" + _
-                        "if($a.value==$a.getAttribute(""mask""))$a.value="""";}")
+                "function EE_LostFocus(box){" + _
+                        "if(box.value==box.getAttribute(""mask""))box.value="""";}")
 
 
         s.Append(vbCrLf + vbCrLf)
